@@ -34,7 +34,7 @@ Namespace Utilitarios
                 If escolherPasta IsNot Nothing Then
                     ' Releasing in Finally frees the COM dialog on every exit path, including the
                     ' returns inside Try.
-                    Marshal.ReleaseComObject(escolherPasta)
+                    If Marshal.IsComObject(escolherPasta) Then Marshal.ReleaseComObject(escolherPasta)
                     escolherPasta = Nothing
                 End If
             End Try
@@ -67,7 +67,7 @@ Namespace Utilitarios
                 Return New List(Of String)
             Finally
                 If escolherPasta IsNot Nothing Then
-                    Marshal.ReleaseComObject(escolherPasta)
+                    If Marshal.IsComObject(escolherPasta) Then Marshal.ReleaseComObject(escolherPasta)
                     escolherPasta = Nothing
                 End If
             End Try

@@ -1,7 +1,7 @@
 Imports TransferidorXML.Rotinas.Geral
 Namespace Funcoes.Excel
 
-    Public Class FuncoesExcel
+    Partial Public Class FuncoesExcel
 
 
         ''' <summary>

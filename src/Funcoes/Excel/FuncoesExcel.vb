@@ -9,7 +9,7 @@ Namespace Funcoes.Excel
 ''' headers on row 2 and keys from row 3. This workbook's "Chaves Selecionadas" sheet has a header
 ''' on row 1, keys in column A and status in column B from row 2.
 ''' </summary>
-Public Class FuncoesExcel
+Partial Public Class FuncoesExcel
 
     ''' <summary>
     ''' Groups a found sheet, its key column number and an outcome flag with an error message.
