@@ -34,7 +34,7 @@ Friend Module Apoio
     ''' <summary>Opens the document (by default a new copy) as Excel does, with ThisWorkbook over it.</summary>
     Function AbrirDocumento(Optional caminho As String = Nothing) As Workbook
         Dim pasta = New Application().Workbooks.Open(If(caminho, CopiarDocumento()))
-        Dim ignorado As New ThisWorkbook(pasta)
+        Dim customizacao As New ThisWorkbook(pasta) ' sets Globals.ThisWorkbook
         Return pasta
     End Function
 
