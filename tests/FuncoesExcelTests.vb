@@ -35,6 +35,10 @@ Public Class FuncoesExcelTests
         Assert.Equal("Chaves de Acesso", Celula(pasta, "A1"))
         Assert.Equal({Chave(1), Nothing, Chave(3), Nothing}, CType(Celula(pasta, "A2:A5"), Object(,)).Cast(Of Object)())
         Assert.Null(Celula(pasta, "B2"))
+
+        ' A report with one key gives one cell, not an array.
+        Assert.Equal(1, fnExcel.ImportarChavesAcesso(New List(Of String) From {GravarRelatorio({Chave(9)})}))
+        Assert.Equal({Chave(9), Nothing}, CType(Celula(pasta, "A2:A3"), Object(,)).Cast(Of Object)())
     End Sub
 
     <Fact>
@@ -43,6 +47,9 @@ Public Class FuncoesExcelTests
         PreencherChaves(pasta, {" " & Chave(2) & " "}, {Chave(1)}, {""}, {Chave(2)})
 
         Assert.Equal({Chave(1), Chave(2)}, fnExcel.CarregarChavesAcesso())
+
+        PreencherChaves(AbrirDocumento(), {Chave(3)})
+        Assert.Equal({Chave(3)}, fnExcel.CarregarChavesAcesso())
     End Sub
 
     <Fact>

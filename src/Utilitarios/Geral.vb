@@ -93,6 +93,7 @@ Namespace Utilitarios
                     propriedades.Add("PASTA_DESTINO", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Caminho)
                 End If
             Catch ex As Exception
+                MessageBox.Show("Erro ao salvar a pasta destino: " & ex.Message, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End Sub
 

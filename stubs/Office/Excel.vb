@@ -48,6 +48,10 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             Return coluna
         End Function
+
+        ''' <summary>Ends Excel's process; the stand-in runs none, so there is nothing to end.</summary>
+        Public Sub Quit()
+        End Sub
     End Class
 
     Public Class Workbooks

@@ -51,11 +51,12 @@ Partial Public Class FuncoesExcel
     ''' result is 0.
     ''' </summary>
     Public Function ImportarChavesAcesso(ByRef PastasExcel As List(Of String)) As Long
+        Dim ExcelApp As Microsoft.Office.Interop.Excel.Application = Nothing
         Try
             If PastasExcel IsNot Nothing Then
                 ' This is a separate hidden Excel instance, so opening the source files does not
-                ' show them to the user.
-                Dim ExcelApp As New Microsoft.Office.Interop.Excel.Application()
+                ' show them to the user. It is quit and released on every way out.
+                ExcelApp = New Microsoft.Office.Interop.Excel.Application()
                 ExcelApp.Visible = False
 
                 With ExcelApp
@@ -91,6 +92,11 @@ Partial Public Class FuncoesExcel
             End If
         Catch ex As Exception
             MessageBox.Show("Erro geral: " & ex.Message)
+        Finally
+            If ExcelApp IsNot Nothing Then
+                ExcelApp.Quit()
+                LiberarObjeto(ExcelApp)
+            End If
         End Try
     End Function
 
@@ -153,8 +159,16 @@ Partial Public Class FuncoesExcel
 
             Dim IntervaloDeDados As Range = Planilha.Range(Planilha.Cells(3, ColunaChave), Planilha.Cells(UltimaLinha, ColunaChave))
 
-            Dim TempUBound As Long = UBound(IntervaloDeDados.Value, 1)
-            Dim ArrayTempDados(,) As Object = IntervaloDeDados.Value
+            ' One cell gives its value, not an array, so it is put in a 1-based (1, 1) array, as
+            ' more rows give.
+            Dim ArrayTempDados(,) As Object
+            If UltimaLinha = 3 Then
+                ArrayTempDados = Array.CreateInstance(GetType(Object), {1, 1}, {1, 1})
+                ArrayTempDados(1, 1) = IntervaloDeDados.Value
+            Else
+                ArrayTempDados = IntervaloDeDados.Value
+            End If
+            Dim TempUBound As Long = UBound(ArrayTempDados, 1)
 
             Return ArrayTempDados
 
@@ -246,8 +260,11 @@ Partial Public Class FuncoesExcel
                 Return chaves
             End If
 
-            ' Carrega as chaves diretamente para a lista usando LINQ
-            chaves = CType(Worksheet.Range($"A2:A{UltimaLinha}").Value, Object(,)).
+            ' Carrega as chaves diretamente para a lista usando LINQ; one cell gives its value, not
+            ' an array.
+            Dim Valores As Object = Worksheet.Range($"A2:A{UltimaLinha}").Value
+            If UltimaLinha = 2 Then Valores = New Object(,) {{Valores}}
+            chaves = CType(Valores, Object(,)).
                      Cast(Of Object).
                      Where(Function(x) x IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(CStr(x))).
                      Select(Function(x) CStr(x).Trim).
