@@ -1,4 +1,3 @@
-Imports TransferidorXML.Rotinas.Geral
 Namespace Funcoes.Excel
 
     Partial Public Class FuncoesExcel
