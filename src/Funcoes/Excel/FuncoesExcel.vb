@@ -168,7 +168,6 @@ Partial Public Class FuncoesExcel
             Else
                 ArrayTempDados = IntervaloDeDados.Value
             End If
-            Dim TempUBound As Long = UBound(ArrayTempDados, 1)
 
             Return ArrayTempDados
 
