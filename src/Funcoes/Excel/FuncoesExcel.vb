@@ -104,11 +104,11 @@ Partial Public Class FuncoesExcel
     ''' Releases the COM reference so Excel can free the object. ByRef clears the caller's variable,
     ''' so a second call does nothing. Errors are swallowed.
     ''' </summary>
-    Private Sub LiberarObjeto(ByRef PastaExcel As Object)
+    Private Sub LiberarObjeto(ByRef Objeto As Object)
         Try
-            If PastaExcel IsNot Nothing Then
-                Marshal.ReleaseComObject(PastaExcel)
-                PastaExcel = Nothing
+            If Objeto IsNot Nothing Then
+                Marshal.ReleaseComObject(Objeto)
+                Objeto = Nothing
             End If
         Catch
         End Try
