@@ -38,15 +38,15 @@ Public Class FuncoesXML
 
             ' Procura o atributo 'Id' na tag infNFe
             ' Xpath procura pela primeiro nó onde uma TAG da solicitação acontece
-            Dim infNFeNode As XmlNode = xmlDoc.SelectSingleNode("//@Id", xmlNsManager)
+            Dim atributoId As XmlNode = xmlDoc.SelectSingleNode("//@Id", xmlNsManager)
 
             ' Verifica se o nó e o atributo existem
-            If infNFeNode Is Nothing Then
+            If atributoId Is Nothing Then
                 Return
             End If
 
             ' Extrai o valor do atributo Id, removendo o prefixo 'NFe'
-            Dim ChaveXML As String = infNFeNode.Value.Replace("NFe", "")
+            Dim ChaveXML As String = atributoId.Value.Replace("NFe", "")
 
             ' Valida o valor extraído usando o método ValidarChaveAcesso
             If Not ValidarChaveAcesso(ChaveXML) Then
